@@ -8,7 +8,7 @@ Public Class Form1
     '调用AVICAP32.DLL动态链接库对摄像头(USB)进行捕获初始化和驱动
     Declare Function SendMessage Lib "user32" Alias "SendMessageA" _
         (ByVal hwnd As Integer, ByVal wMsg As Integer, _
-        ByVal wParam As Integer, ByVal lParam As Object) As Integer
+        ByVal wParam As Integer, ByVal lParam As Integer) As Integer
     Declare Function SetWindowPos Lib "user32" Alias "SetWindowPos" _
         (ByVal hwnd As Integer, ByVal hWndInsertAfter As Integer, _
         ByVal x As Integer, ByVal y As Integer, _
