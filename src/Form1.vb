@@ -183,6 +183,10 @@ Public Class Form1
     End Sub
 
     Private Sub btnStop_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnStop.Click
+        ClosePreviewWindow()
+        btnSave.Enabled = False
+        btnStop.Enabled = False
+        btnStart.Enabled = True
     End Sub
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click

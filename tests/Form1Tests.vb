@@ -38,4 +38,21 @@ Public Class Form1Tests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub StopClosesThePreviewAndStartOpensItAgain()
+        Camera(New Bitmap(4, 3))
+        Using form = Shown()
+            Dim previewWindow = CInt(GetType(Form1).GetField("hHwnd", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(form))
+            form.btnStop.PerformClick()
+            Assert.False(Form1.DestroyWindow(previewWindow)) ' already destroyed by btnStop
+            Assert.True(form.btnStart.Enabled)
+            Assert.False(form.btnStop.Enabled)
+            Assert.False(form.btnSave.Enabled)
+            form.btnStart.PerformClick()
+            Assert.False(form.btnStart.Enabled)
+            Assert.True(form.btnStop.Enabled)
+            Assert.True(form.btnSave.Enabled)
+        End Using
+    End Sub
+
 End Class
