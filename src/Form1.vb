@@ -152,7 +152,7 @@ Public Class Form1
 
             '保存图片在程序启动目录下
 
-            rImage.Save(System.Windows.Forms.Application.StartupPath & "\" & Year(Now) & Month(Now) & Day(Now) & Hour(Now) & Minute(Now) & Second(Now) & ".bmp", System.Drawing.Imaging.ImageFormat.Bmp)
+            rImage.Save(IO.Path.Combine(System.Windows.Forms.Application.StartupPath, Year(Now) & Month(Now) & Day(Now) & Hour(Now) & Minute(Now) & Second(Now) & ".bmp"), System.Drawing.Imaging.ImageFormat.Bmp)
             MsgBox("拍照成功！")
         End If
 

@@ -18,6 +18,46 @@ Public Class Form1Tests
         Return form
     End Function
 
+    ' Runs click while a timer presses the default button of each message box or dialog that it opens;
+    ' returns how many it answered.
+    Private Shared Function Answering(click As Action) As Integer
+        Dim answered = 0
+        Using timer As New Timer With {.Interval = 100}
+            AddHandler timer.Tick, Sub()
+                                       For Each open In Application.OpenForms.OfType(Of Form)().Where(Function(f) f.AcceptButton IsNot Nothing).ToArray()
+                                           open.AcceptButton.PerformClick()
+                                           answered += 1
+                                       Next
+                                   End Sub
+            timer.Start()
+            click()
+        End Using
+        Return answered
+    End Function
+
+    ' Clicks btnSave, answering its message, and returns the .bmp that it saved in the program's folder.
+    Private Shared Function Snapshot(form As Form1) As String
+        Dim before = Directory.GetFiles(Application.StartupPath, "*.bmp")
+        Assert.Equal(1, Answering(AddressOf form.btnSave.PerformClick))
+        Return Directory.GetFiles(Application.StartupPath, "*.bmp").Except(before).Single()
+    End Function
+
+    Private Shared Function Pattern() As Bitmap
+        Dim picture As New Bitmap(3, 2)
+        For i = 0 To 5
+            picture.SetPixel(i Mod 3, i \ 3, Color.FromArgb(255, 40 * i, 255 - 40 * i, 7 * i))
+        Next
+        Return picture
+    End Function
+
+    Private Shared Sub AssertSamePixels(expected As Bitmap, actual As Image)
+        Dim bitmap = CType(actual, Bitmap)
+        Assert.Equal(expected.Size, bitmap.Size)
+        For i = 0 To expected.Width * expected.Height - 1
+            Assert.Equal(expected.GetPixel(i Mod expected.Width, i \ expected.Width).ToArgb(), bitmap.GetPixel(i Mod expected.Width, i \ expected.Width).ToArgb())
+        Next
+    End Sub
+
     <Fact>
     Public Sub StartListsEachDeviceAndStartsThePreview()
         Dim files = Camera(New Bitmap(4, 3), New Bitmap(2, 2))
@@ -52,6 +92,22 @@ Public Class Form1Tests
             Assert.False(form.btnStart.Enabled)
             Assert.True(form.btnStop.Enabled)
             Assert.True(form.btnSave.Enabled)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SnapshotShowsThePictureAndSavesItInTheProgramsFolder()
+        Dim picture = Pattern()
+        Camera(picture)
+        Using form = Shown()
+            Dim saved = Snapshot(form)
+            Using file As New Bitmap(saved)
+                AssertSamePixels(picture, file)
+            End Using
+            IO.File.Delete(saved)
+            AssertSamePixels(picture, form.PictureBox8.Image)
+            Assert.True(form.btnStart.Enabled)
+            Assert.False(form.btnStop.Enabled)
         End Using
     End Sub
 
