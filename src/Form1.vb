@@ -191,7 +191,7 @@ Public Class Form1
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         If sfdImage.ShowDialog = Windows.Forms.DialogResult.OK Then
-
+            If PictureBox8.Image IsNot Nothing Then PictureBox8.Image.Save(sfdImage.FileName, ImageFormat.Bmp)
         End If
 
 

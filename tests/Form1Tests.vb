@@ -111,4 +111,23 @@ Public Class Form1Tests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub Button1SavesTheSnapshotUnderTheChosenNameAndNothingBeforeOne()
+        Dim picture = Pattern()
+        Camera(picture)
+        ' A folder of its own: Mono's save dialog can deadlock while it makes thumbnails of other pictures.
+        Dim chosen = Path.Combine(Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))).FullName, "chosen.bmp")
+        Using form = Shown()
+            form.sfdImage.FileName = chosen
+            Assert.Equal(1, Answering(AddressOf form.Button1.PerformClick))
+            Assert.False(IO.File.Exists(chosen))
+            IO.File.Delete(Snapshot(form))
+            Assert.Equal(1, Answering(AddressOf form.Button1.PerformClick))
+            Using file As New Bitmap(chosen)
+                AssertSamePixels(picture, file)
+            End Using
+            IO.File.Delete(chosen)
+        End Using
+    End Sub
+
 End Class
