@@ -58,14 +58,19 @@ Public Class Form1Tests
         Next
     End Sub
 
+    ' While the preview runs btnStart is disabled and btnStop and btnSave are enabled; when it stops, the other way round.
+    Private Shared Sub AssertPreviewing(form As Form1, previewing As Boolean)
+        Assert.Equal(Not previewing, form.btnStart.Enabled)
+        Assert.Equal(previewing, form.btnStop.Enabled)
+        Assert.Equal(previewing, form.btnSave.Enabled)
+    End Sub
+
     <Fact>
     Public Sub StartListsEachDeviceAndStartsThePreview()
         Dim files = Camera(New Bitmap(4, 3), New Bitmap(2, 2))
         Using form = Shown()
             Assert.Equal({Path.GetFileName(files(0)), Path.GetFileName(files(1))}, form.lstDevices.Items.Cast(Of String)())
-            Assert.False(form.btnStart.Enabled)
-            Assert.True(form.btnStop.Enabled)
-            Assert.True(form.btnSave.Enabled)
+            AssertPreviewing(form, True)
         End Using
     End Sub
 
@@ -85,13 +90,9 @@ Public Class Form1Tests
             Dim previewWindow = CInt(GetType(Form1).GetField("hHwnd", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(form))
             form.btnStop.PerformClick()
             Assert.False(Form1.DestroyWindow(previewWindow)) ' already destroyed by btnStop
-            Assert.True(form.btnStart.Enabled)
-            Assert.False(form.btnStop.Enabled)
-            Assert.False(form.btnSave.Enabled)
+            AssertPreviewing(form, False)
             form.btnStart.PerformClick()
-            Assert.False(form.btnStart.Enabled)
-            Assert.True(form.btnStop.Enabled)
-            Assert.True(form.btnSave.Enabled)
+            AssertPreviewing(form, True)
         End Using
     End Sub
 
