@@ -81,6 +81,8 @@ Public Class Form1
 
         '摄像头的显示会显示在PictureBox上，就像播放AVI一样，可拍照并进行保存成图片bmp文件
         '调用capCreateCaptureEx API 打开第一个摄像头（即插即用），并显示它的视频
+        ' A preview that a snapshot left open is closed first, so that only one window stays connected.
+        If hHwnd <> 0 Then ClosePreviewWindow()
         hHwnd = capCreateCaptureWindowA(iDevice, WS_VISIBLE Or WS_CHILD, 0, 0, _
                     640, 480, PictureBox8.Handle.ToInt32, 0)
 
@@ -170,6 +172,7 @@ Public Class Form1
 
         '关闭预览窗口
         DestroyWindow(hHwnd)
+        hHwnd = 0
 
     End Sub
 

@@ -65,6 +65,10 @@ Public Class Form1Tests
         Assert.Equal(previewing, form.btnSave.Enabled)
     End Sub
 
+    Private Shared Function PreviewWindowHandle(form As Form1) As Integer
+        Return CInt(GetType(Form1).GetField("hHwnd", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(form))
+    End Function
+
     <Fact>
     Public Sub StartListsEachDeviceAndStartsThePreview()
         Dim files = Camera(New Bitmap(4, 3), New Bitmap(2, 2))
@@ -87,7 +91,7 @@ Public Class Form1Tests
     Public Sub StopClosesThePreviewAndStartOpensItAgain()
         Camera(New Bitmap(4, 3))
         Using form = Shown()
-            Dim previewWindow = CInt(GetType(Form1).GetField("hHwnd", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(form))
+            Dim previewWindow = PreviewWindowHandle(form)
             form.btnStop.PerformClick()
             Assert.False(Form1.DestroyWindow(previewWindow)) ' already destroyed by btnStop
             AssertPreviewing(form, False)
@@ -109,6 +113,9 @@ Public Class Form1Tests
             AssertSamePixels(picture, form.PictureBox8.Image)
             Assert.True(form.btnStart.Enabled)
             Assert.False(form.btnStop.Enabled)
+            Dim previewWindow = PreviewWindowHandle(form)
+            form.btnStart.PerformClick()
+            Assert.False(Form1.DestroyWindow(previewWindow)) ' btnStart closed the preview that the snapshot left open
         End Using
     End Sub
 
