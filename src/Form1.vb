@@ -181,6 +181,10 @@ Public Class Form1
         OpenPreviewWindow()      '打开摄像头设备
     End Sub
 
+    Private Sub Form1_FormClosed(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+        If hHwnd <> 0 Then ClosePreviewWindow()
+    End Sub
+
     Private Sub btnStart_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnStart.Click
         OpenPreviewWindow()
     End Sub
