@@ -82,7 +82,7 @@ Public Class Form1
         '摄像头的显示会显示在PictureBox上，就像播放AVI一样，可拍照并进行保存成图片bmp文件
         '调用capCreateCaptureEx API 打开第一个摄像头（即插即用），并显示它的视频
         ' A preview that a snapshot left open is closed first, so that only one window stays connected.
-        If hHwnd <> 0 Then ClosePreviewWindow()
+        ClosePreviewWindow()
         hHwnd = capCreateCaptureWindowA(iDevice, WS_VISIBLE Or WS_CHILD, 0, 0, _
                     640, 480, PictureBox8.Handle.ToInt32, 0)
 
@@ -165,6 +165,7 @@ Public Class Form1
     ''' only afterwards.
     ''' </summary>
     Private Sub ClosePreviewWindow()
+        If hHwnd = 0 Then Exit Sub ' no preview window is open
 
         '断开到摄像头设备的连接
 
@@ -182,7 +183,7 @@ Public Class Form1
     End Sub
 
     Private Sub Form1_FormClosed(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
-        If hHwnd <> 0 Then ClosePreviewWindow()
+        ClosePreviewWindow()
     End Sub
 
     Private Sub btnStart_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnStart.Click
