@@ -75,8 +75,6 @@ Public Class Form1
     Private Sub OpenPreviewWindow()
 
         ' The capture window is created at 640x480 and then resized to the picture box's size.
-        Dim iHeight As Integer = PictureBox8.Height
-        Dim iWidth As Integer = PictureBox8.Width
 
 
         '摄像头的显示会显示在PictureBox上，就像播放AVI一样，可拍照并进行保存成图片bmp文件
