@@ -14,7 +14,7 @@ Public Class Form1
         ByVal x As Integer, ByVal y As Integer, _
         ByVal cx As Integer, ByVal cy As Integer, _
         ByVal wFlags As Integer) As Integer
-    Declare Function DestroyWindow Lib "user32" (ByVal hndw As Integer) As Boolean
+    Declare Function DestroyWindow Lib "user32" (ByVal hwnd As Integer) As Boolean
     Declare Function capCreateCaptureWindowA Lib "avicap32.dll" _
         (ByVal lpszWindowName As String, ByVal dwStyle As Integer, _
         ByVal x As Integer, ByVal y As Integer, _
